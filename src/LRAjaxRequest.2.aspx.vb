@@ -7,8 +7,8 @@ Imports System.Net
 Imports System.Text
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports Cylaza.Mediware.CAS.Domain
-Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Core
 Imports System.Web
 
 Partial Public Class LRAjaxRequest

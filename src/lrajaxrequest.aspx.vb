@@ -21,6 +21,34 @@ Partial Public Class LRAjaxRequest
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
 
+    ''' <summary>Answers the request with the list that its field Type names.</summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Select Case Request("Type")
+            Case "LR_ResultEntryHomeLoad"
+                LR_ResultEntryHomeLoad()
+            Case "LR_ResultVerificationHomeLoad"
+                LoadRights()
+                LR_ResultVerificationHomeLoad()
+            Case "LR_ResultEntryBillWiseHomeLoad"
+                LR_ResultEntryBillWiseHomeLoad()
+            Case "LR_AddendumEntryHome"
+                LR_AddendumEntryHome()
+            Case "LR_Culture"
+                LR_Culture(Request("Searchval"))
+            Case "LR_SpecimenTypes"
+                LR_SpecimenTypes(Request("sWord"), Request("SMCODE"))
+            Case "LR_AnatomicalSite"
+                LR_AnatomicalSite(Request("sFilter"))
+            Case "LR_Isolation"
+                LR_Isolation(Request("Searchval"))
+        End Select
+    End Sub
+
+    ''' <summary>Loads the signed-in user's menu rights (rows with CMENU_UNIQUEID) into ViewState("Rights").</summary>
+    Private Sub LoadRights()
+        ViewState("Rights") = DBHelper.GetDataTable("SELECT cmenu_uniqueid FROM userrights WHERE us_code = @uscode", "uscode", Session("UserCode"))
+    End Sub
+
 #Region "LR Result Entry"
     Private Sub LR_ResultEntryHomeLoad()
         Try
