@@ -44,6 +44,14 @@ Partial Public Class LRAjaxRequest
         End Select
     End Sub
 
+    ' Page_Load is wired by Handles alone, as AutoEventWireup="false" in a page directive would say:
+    ' Web.config maps the class itself, with no .aspx, and the host would otherwise wire it by its name too.
+    Protected Overrides ReadOnly Property SupportAutoEvents As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
     ''' <summary>Loads the signed-in user's menu rights (rows with CMENU_UNIQUEID) into ViewState("Rights").</summary>
     Private Sub LoadRights()
         ViewState("Rights") = DBHelper.GetDataTable("SELECT cmenu_uniqueid FROM userrights WHERE us_code = @uscode", "uscode", Session("UserCode"))
