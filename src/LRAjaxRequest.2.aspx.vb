@@ -394,7 +394,7 @@ Partial Public Class LRAjaxRequest
                                 TrSummary = "<img src='../img/TreatmentSum.png' id='btnTrSummary' alt='Treatment Summary' class='NewButton PToolClick' title='" & IIf(row("BMC_IPOP") = "O", "Treatment Summary", "Progress Note Summary") & "'"
                                 TrSummary += "style='margin-top: -5px;margin-left: 10px;display: inline;float: right;height: 13px;' data-ptno='" & HttpUtility.HtmlEncode(row("PT_NO").ToString()) & "' data-ipop='" & HttpUtility.HtmlEncode(row("BMC_IPOP").ToString()) & "' "
                                 TrSummary += "data-IPNo='" & HttpUtility.HtmlEncode(row("ip_no").ToString()) & "' "
-                                TrSummary += "data-docode='" & HttpUtility.HtmlEncode(row("do_code").ToString()) & "' "
+                                TrSummary += "data-docode='" & HttpUtility.HtmlEncode(row("do_code").ToString()) & "' />"
                             Else
                                 TrSummary = ""
                             End If

@@ -247,10 +247,10 @@ Partial Public Class LRAjaxRequest
                     ptphoto = ""
                     If row("ttc_pttype") = "VIP" Then
                         Vip = Vip + 1
-                        ptphoto = "<img src=' float: right;padding: 2px 4px;' src='../img/vip.png' alt='VIP' />"
+                        ptphoto = "<img style=' float: right;padding: 2px 4px;' src='../img/vip.png' alt='VIP' />"
                     ElseIf row("ttc_pttype") = "VVIP" Then
                         vvip = vvip + 1
-                        ptphoto = "<img src=' float: right;padding: 2px 4px;' src='../img/vvip.png' alt='VVIP' /> "
+                        ptphoto = "<img style=' float: right;padding: 2px 4px;' src='../img/vvip.png' alt='VVIP' /> "
                     End If
 
                     SpclReq = ""
