@@ -19,14 +19,12 @@ fi
 
 dotnet build src/App.vbproj -nologo -v q
 
-for pidfile in "$run/nginx.pid" "$run/fastcgi.pid"; do
-    [ -f "$pidfile" ] && kill "$(cat "$pidfile")" 2>/dev/null || true
-    rm -f "$pidfile"
-done
+# A site started before is stopped first.
+pkill -f "nginx -c $run/nginx.conf" || true
+pkill -f "fastcgi-mono-server4.exe /applications=/:$root/src " || true
 sleep 1
 MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:"$FCGI_PORT" \
     >"$run/fastcgi.log" 2>&1 < /dev/null &
-echo $! > "$run/fastcgi.pid"
 
 cat > "$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
