@@ -21,9 +21,9 @@ dotnet build src/App.vbproj -nologo -v q
 
 # A site started before is stopped first.
 pkill -f "nginx -c $run/nginx.conf" || true
-pkill -f "fastcgi-mono-server4.exe /applications=/:$root/src " || true
+pkill -f "fastcgi-mono-server4.exe .*/socket=tcp:127.0.0.1:$FCGI_PORT" || true
 sleep 1
-MONO_IOMAP=all setsid fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:"$FCGI_PORT" \
+setsid fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:"$FCGI_PORT" \
     >"$run/fastcgi.log" 2>&1 < /dev/null &
 
 cat > "$run/nginx.conf" <<CONF

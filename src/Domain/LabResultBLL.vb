@@ -102,7 +102,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ''' <summary>The hospital's specimen types whose description contains the text, ignoring case; SmCode, where given, keeps that sample's types.</summary>
         Public Function GetSpecimenTypes(ByVal SearchText As String, ByVal HoCode As String, ByVal SmCode As String) As DataTable
-            Return GetDataTable("SELECT st_code, stc_desc FROM specimentype WHERE ho_code = @hocode AND (@smcode = '' OR sm_code = @smcode)" &
+            Return GetDataTable("SELECT st_code, stc_desc FROM specimentype WHERE ho_code = @hocode AND (COALESCE(@smcode, '') = '' OR sm_code = @smcode)" &
                                 " AND STRPOS(UPPER(stc_desc), UPPER(@text)) > 0 ORDER BY stc_desc", "hocode", HoCode, "smcode", SmCode, "text", SearchText)
         End Function
 
