@@ -30,6 +30,7 @@ Public Class LookupTests
         Assert.DoesNotContain(k & "2", html)
         Assert.DoesNotContain(k & "3", html)
         Assert.Contains(k & "2", Ask(client, "Type=LR_SpecimenTypes&SMCODE=&sWord=" & k))
+        Assert.Contains(k & "2", Ask(client, "Type=LR_SpecimenTypes&sWord=" & k))
     End Sub
 
     <Fact>

@@ -92,7 +92,7 @@ CREATE TABLE testresult (
     tsc_machineresult      varchar(1)    NOT NULL DEFAULT 'N',
     tsc_testoutside        varchar(1)    NOT NULL DEFAULT 'N',
     tsc_testoutsideremarks varchar(500),
-    tsc_entered            varchar(1),                          -- N or NULL not entered, Y entered, J verified at entry
+    tsc_entered            varchar(1),                          -- N or NULL: not entered; Y or J: entered
     tsd_entdate            timestamp,
     tsc_provisional        varchar(1)    NOT NULL DEFAULT 'N',
     tsc_addendum           varchar(1)    NOT NULL DEFAULT 'N',
