@@ -84,7 +84,7 @@ Partial Public Class LRAjaxRequest
             oLabParameter = New LABParameterSettingDTO
             oLabParameter = New LabResultBLL().GetLabParameter(Session("HoCode"), Session("LbCode"))
 
-            PgCode = Session("PgCode")
+            PgCode = Convert.ToString(Session("PgCode"))
             If PgCode.Trim = "ALL" Then
                 dtpgroup = oResultBLL.GetProcedureGroups(Request("Module"), Session("UserCode"))
                 PgCode = ""
@@ -411,7 +411,7 @@ Partial Public Class LRAjaxRequest
                     End If
 
                     sbHTML.AppendLine("<td>Name  <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(ptName, VbStrConv.ProperCase)) & "&nbsp;" & TrSummary & "</span>" & Dnr & "</td>")
-                    sbHTML.AppendLine("<td>Doctor <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(row("DOC_NAME"), VbStrConv.ProperCase)) & "</span>")
+                    sbHTML.AppendLine("<td>Doctor <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(Convert.ToString(row("DOC_NAME")), VbStrConv.ProperCase)) & "</span>")
                     sbHTML.AppendLine("</td>")
 
                     sbHTML.AppendLine("</tr>")

@@ -53,7 +53,7 @@ Partial Public Class LRAjaxRequest
             End If
 
 
-            scode = CStr(Session("PgCode"))
+            scode = Convert.ToString(Session("PgCode"))
 
             If scode.Trim = "ALL" Then
                 dt = LRBLL.GetProcedureGroups(Request("Module"), CStr(Session("UserCode")))
@@ -358,7 +358,7 @@ Partial Public Class LRAjaxRequest
                     End If
                     sbToDisplay.AppendLine("<td>Name  <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(strName, vbProperCase)) & "&nbsp;/" & sGender & "&nbsp;" & strRights & "</span>" & spcleimgdonor & "</td>")
 
-                    sbToDisplay.AppendLine("<td>Doctor <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(row("DOC_NAME"), vbProperCase)) & "</span></td>")
+                    sbToDisplay.AppendLine("<td>Doctor <span class='DispValue'>" & HttpUtility.HtmlEncode(StrConv(Convert.ToString(row("DOC_NAME")), vbProperCase)) & "</span></td>")
 
                     sbToDisplay.AppendLine("</tr>")
                     sbToDisplay.AppendLine("</table></div>")

@@ -28,7 +28,7 @@ Partial Public Class LRAjaxRequest
             _HosDto = _SettingsBLL.GetHospitalSettings()
             ''ProcGroups
             Dim _DateType As String = Request("DateType")
-            Dim PgCode As String = Session("PgCode")
+            Dim PgCode As String = Convert.ToString(Session("PgCode"))
             Dim _FromDate As DateTime, _ToDate As DateTime
 
             If PgCode.Trim = "ALL" Then
@@ -158,7 +158,7 @@ Partial Public Class LRAjaxRequest
                 _strCondition += " And Billmast.Mh_Code = '" & Request("Clinic").Replace("'", "''") & "' "
             End If
             _strCondition += " And Testresult.Laboutlet = '" & Session("LbCode").ToString.Trim & "' "
-            If Request("Fdate").Trim.Length > 0 And Request("Tdate").Trim.Length > 0 Then
+            If Trim(Request("Fdate")).Length > 0 And Trim(Request("Tdate")).Length > 0 Then
                 If (Not IsNothing(Request("Fdate"))) And (Not IsNothing(Request("Tdate"))) Then
                     If (ObjGenFn.ConvertToDate(Request("Fdate").Trim, _FromDate, "dd/MM/yyyy")) = False Then
                         _FromDate = DateTime.Now.AddDays(-15)
@@ -258,6 +258,7 @@ Partial Public Class LRAjaxRequest
                         End If
                         Str.AppendLine("<td  title='" & Server.HtmlEncode(proname(0)("Pdc_Desc").ToString.Trim) & "'>" & Server.HtmlEncode(PrName) & "</td>")
                     Else
+                        PrName = ""
                         Str.AppendLine("<td ></td>")
                     End If
                     Dim PName2 As String = ""
@@ -344,7 +345,7 @@ Partial Public Class LRAjaxRequest
                         Infect = "<div class='InfectionFlag'><img id='imgalert' class='Vulnerable Contagious' src='../img/Diseases.png' alt='alert img' width='16px'>"
                     End If
                     If (DR("Bdc_Remarks").ToString <> "") Then
-                        Infect = "<img src='../img/remarks.png' id='imgRemarks' data-value='" + Server.HtmlEncode(DR("BillRemarks").ToString) + "' class='RemarksFlag' runat='server' style='float:right;' />"
+                        Infect &= "<img src='../img/remarks.png' id='imgRemarks' data-value='" + Server.HtmlEncode(DR("BillRemarks").ToString) + "' class='RemarksFlag' runat='server' style='float:right;' />"
                     End If
                     Str.AppendLine("<td>" & ResType & "" & MechineResultCol & "" & Infect & "</td>")
                     Str.AppendLine("<td title='" & Server.HtmlEncode(DR("Mhc_Desc").ToString.Trim) & "'>" & Server.HtmlEncode(DR("Mhc_Alias").ToString) & "</td>")
@@ -359,11 +360,11 @@ Partial Public Class LRAjaxRequest
                     Str.AppendLine("<td><input type='Button' id='btnresultEntry_" & Server.HtmlEncode(DR("Bmc_Slno").ToString & DR("Tsc_Pdcodesub").ToString) & "' data-ptType='" & vvipType & "' data-PdCode='" & Server.HtmlEncode(DR("Pd_Code").ToString.Trim) & "' data-BmcSlno='" & Server.HtmlEncode(DR("Bmc_Slno").ToString.Trim) & "' data-SmcSlno='" & Server.HtmlEncode(DR("Smc_Slno").ToString) & "' data-nametest='" & Server.HtmlEncode(DR("Pdc_Desc").ToString.Trim) & "' data-namemainproc='" & Server.HtmlEncode(PrName) & "'  data-test='" & Server.HtmlEncode(DR("Tsc_Pdcodesub").ToString.Trim) & "' data-BmcCnt='" & Server.HtmlEncode(DR("Bmc_Cnt").ToString.Trim) & "' data-Type='" & Server.HtmlEncode(ReportType.Trim) & "' data-pgcode='" & Server.HtmlEncode(DR("Pg_Code").ToString.Trim) & "' class='NewButton' value='Result' style='margin-top: -1px;' /></td>")
                     Str.AppendLine("</tr>")
                 Next
-                If slno = 0 Then
-                    Str.AppendLine("<tr>")
-                    Str.AppendLine("<td colspan='19' style='text-align:center'>No Results !</td>")
-                    Str.AppendLine("</tr>")
-                End If
+            End If
+            If slno = 0 Then
+                Str.AppendLine("<tr>")
+                Str.AppendLine("<td colspan='19' style='text-align:center'>No Results !</td>")
+                Str.AppendLine("</tr>")
             End If
             Str.AppendLine("</tbody></table>")
             Str.AppendLine("    </div>")
@@ -450,6 +451,7 @@ Partial Public Class LRAjaxRequest
         Catch Ex As Exception
             Dim objTextFile As New GenFunction()
             objTextFile.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & Ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, Ex, "", "")
+            Response.Write("Failed To Load Addendum Entry Home! Please Check Error Log !")
 
         End Try
     End Sub

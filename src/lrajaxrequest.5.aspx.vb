@@ -26,7 +26,7 @@ Partial Public Class LRAjaxRequest
                 sbRcollectinfo.AppendLine("</Ul>")
             Else
                 sbRcollectinfo.AppendLine("<Ul>")
-                sbRcollectinfo.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbRcollectinfo.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sbRcollectinfo.AppendLine("</Ul>")
             End If
             Response.Write(sbRcollectinfo.ToString())
@@ -57,7 +57,7 @@ Partial Public Class LRAjaxRequest
                 Next
 
             Else
-                sbSTList.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbSTList.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
             End If
 
             sbSTList.AppendLine("</Ul>")
@@ -87,7 +87,7 @@ Partial Public Class LRAjaxRequest
                 Next
 
             Else
-                sbStList.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbStList.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
             End If
 
             sbStList.AppendLine("</Ul>")
@@ -113,7 +113,7 @@ Partial Public Class LRAjaxRequest
                 sbRcollectinfo.AppendLine("</Ul>")
             Else
                 sbRcollectinfo.AppendLine("<Ul>")
-                sbRcollectinfo.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                sbRcollectinfo.AppendLine("<li><a><span style='color:red'>No Data Found</span></a></li>")
                 sbRcollectinfo.AppendLine("</Ul>")
             End If
             Response.Write(sbRcollectinfo.ToString())
@@ -127,7 +127,7 @@ Partial Public Class LRAjaxRequest
     ''' <summary>
     ''' Builds one entry's HTML label. Every case-insensitive occurrence of search in text is
     ''' wrapped in a red span, and all of text is HTML-encoded. For example, text "Blood Culture"
-    ''' with search "cul" gives "Blood &lt;span style='color:red'&gt;cul&lt;/span&gt;ture".
+    ''' with search "cul" gives "Blood &lt;span style='color:red'&gt;Cul&lt;/span&gt;ture".
     ''' </summary>
     Private Function HighlightMatch(ByVal text As String, ByVal search As String) As String
         If String.IsNullOrEmpty(search) Then Return Server.HtmlEncode(text)
@@ -137,9 +137,7 @@ Partial Public Class LRAjaxRequest
         ' Matches never overlap.
         For Each m As System.Text.RegularExpressions.Match In System.Text.RegularExpressions.Regex.Matches(text, System.Text.RegularExpressions.Regex.Escape(search), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             sb.Append(Server.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            ' The typed search text is written here, not the matched slice, so its casing is what
-            ' appears.
-            sb.Append("<span style='color:red'>").Append(Server.HtmlEncode(search)).Append("</span>")
+            sb.Append("<span style='color:red'>").Append(Server.HtmlEncode(m.Value)).Append("</span>")
             pos = m.Index + m.Length
         Next
         ' This appends what follows the last match. With no match, pos is 0 and the whole text is

@@ -83,7 +83,7 @@ Partial Public Class LRAjaxRequest
             Dim StrCurrentpages As String = System.Web.HttpContext.Current.Request.Url.AbsoluteUri
             Dim StrUrl As String = System.Web.HttpContext.Current.Request.Url.AbsolutePath
             Dim StrWeb As String = System.Web.HttpContext.Current.Request.Url.Host
-            Dim PgCode As String = Session("PgCode")
+            Dim PgCode As String = Convert.ToString(Session("PgCode"))
             If PgCode.Trim = "ALL" Then
                 DtRange = Lrbll.GetProcedureGroups(Request("Module"), Session("UserCode"))
                 PgCode = ""
@@ -241,7 +241,7 @@ Partial Public Class LRAjaxRequest
 
             Dim Fdate As String = Request("Fdate")
             Dim Tdate As String = Request("Tdate")
-            If Fdate.Trim.Length > 0 And Tdate.Trim.Length > 0 Then
+            If Trim(Fdate).Length > 0 And Trim(Tdate).Length > 0 Then
                 If GenFun.ConvertToDate(Fdate, DtFrom, "dd/MM/yyyy") = False Then
                     Response.Write("Invalid From Date")
                     Exit Sub
@@ -403,6 +403,7 @@ Partial Public Class LRAjaxRequest
                         htmlStr.AppendLine("<td  title='" & HttpUtility.HtmlEncode(drTest(0)("PDC_DESC").ToString.Trim) & "'>" & HttpUtility.HtmlEncode(ProcName) & Refund & "</td>")
 
                     Else
+                        ProcName = ""
                         htmlStr.AppendLine("<td ></td>")
                     End If
                     Dim TestTrim As String = ""
@@ -494,7 +495,7 @@ Partial Public Class LRAjaxRequest
                     End If
 
                     If dr("BillRemarks").ToString() <> "" Then
-                        HtmlAlert = "<img src='../img/remarks.png' id='imgRemarks' data-value='" & HttpUtility.HtmlEncode(dr("BillRemarks").ToString()) & "' class='RemarksFlag' runat='server' style='float:right;' />"
+                        HtmlAlert &= "<img src='../img/remarks.png' id='imgRemarks' data-value='" & HttpUtility.HtmlEncode(dr("BillRemarks").ToString()) & "' class='RemarksFlag' runat='server' style='float:right;' />"
                     End If
 
                     htmlStr.AppendLine("<td>" & Rtype & "" & MechineResult & "" & HtmlAlert & "</td>")
@@ -534,13 +535,13 @@ Partial Public Class LRAjaxRequest
                     htmlStr.AppendLine("<td><input type='Button' id='btnresultEntry_" & HttpUtility.HtmlEncode(dr("BMC_SLNO").ToString & dr("TSC_PDCODESUB").ToString) & "' data-ptType='" & PtTypeIcon & "' data-PdCode='" & HttpUtility.HtmlEncode(dr("PD_CODE").ToString.Trim) & "' data-BmcSlno='" & HttpUtility.HtmlEncode(dr("BMC_SLNO").ToString.Trim) & "' data-SmcSlno='" & HttpUtility.HtmlEncode(dr("smc_slno").ToString) & "' data-nametest='" & HttpUtility.HtmlEncode(dr("PDC_DESC").ToString.Trim) & "' data-namemainproc='" & HttpUtility.HtmlEncode(ProcName) & "'  data-test='" & HttpUtility.HtmlEncode(dr("TSC_PDCODESUB").ToString.Trim) & "' data-BmcCnt='" & HttpUtility.HtmlEncode(dr("BMC_CNT").ToString.Trim) & "' data-Type='" & HttpUtility.HtmlEncode(ReportType.Trim) & "' data-pgcode='" & HttpUtility.HtmlEncode(dr("PG_CODE").ToString.Trim) & "' class='NewButton' value='Result' style='margin-top: -1px;' /></td>")
                     htmlStr.AppendLine("</tr>")
                 Next
-                If CrSno = 0 Then
-                    htmlStr.AppendLine("<tr>")
-                    htmlStr.AppendLine("<td colspan='19' style='text-align:center'>No Results !</td>")
-                    htmlStr.AppendLine("</tr>")
-                End If
-
             End If
+            If CrSno = 0 Then
+                htmlStr.AppendLine("<tr>")
+                htmlStr.AppendLine("<td colspan='19' style='text-align:center'>No Results !</td>")
+                htmlStr.AppendLine("</tr>")
+            End If
+
             htmlStr.AppendLine("        </tbody></table>")
 
             htmlStr.AppendLine("    </div>")
@@ -631,6 +632,7 @@ Partial Public Class LRAjaxRequest
         Catch ex As Exception
             Dim GeneralFunction As New GenFunction
             GeneralFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            Response.Write("Failed To Load Result Entry Home! Please Check Error Log !")
         End Try
     End Sub
 

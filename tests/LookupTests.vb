@@ -6,7 +6,7 @@ Public Class LookupTests
         Dim k = NewLab()
         Exec("INSERT INTO growth VALUES (@p0 || 'C', 'Blood ' || @p0, 'C'), (@p0 || 'I', 'Isolate ' || @p0, 'I')", k)
         Dim html = Ask(SignIn(k), "Type=LR_Culture&Searchval=" & k.ToUpper)
-        Assert.Contains("onclick=""javascript:InsertCulture('Blood " & k & "','" & k & "C');"">Blood <span style='color:red'>" & k.ToUpper & "</span></a>", html)
+        Assert.Contains("onclick=""javascript:InsertCulture('Blood " & k & "','" & k & "C');"">Blood <span style='color:red'>" & k & "</span></a>", html)
         Assert.DoesNotContain(k & "I", html)
     End Sub
 

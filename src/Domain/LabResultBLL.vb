@@ -12,7 +12,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ' The columns every test list reads, one row a test of a bill.
         Private Const TestListSql As String =
             "SELECT billmast.bmc_slno, billmast.bm_no, billmast.bmd_date, billmast.bmc_ipop, billmast.pt_no, billmast.ptc_name," &
-            " patient.ptc_sex, billmast.ptn_yearage, billmast.ptn_monthage, billmast.ptn_dayage, COALESCE(doctor.doc_name, '') AS doc_name," &
+            " patient.ptc_sex, billmast.ptn_yearage, billmast.ptn_monthage, billmast.ptn_dayage, doctor.doc_name," &
             " billmast.do_code, billmast.ip_no, testresult.ttc_pttype, billmast.bmc_donor, billmast.bmc_mlc," &
             " CASE WHEN patinsurance.ins_slno IS NULL THEN 'N' ELSE 'Y' END AS insured, patient.ptc_infectstatus AS infectstatus," &
             " COALESCE(billdetail.bdc_remarks, '') AS bdc_remarks, COALESCE(billdetail.bdc_remarks, '') AS billremarks," &
