@@ -19,7 +19,7 @@ Partial Public Class LRAjaxRequest
         Dim _LabResultBLL As New LabResultBLL()
         Dim _SampleDT As New DataTable()
         Dim _SettingsBLL As New SettingsBLL()
-        Dim _HosDto As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
+        Dim _HosDto As HospitalSettingsDto
         Dim PrName As String = ""
         Dim _procDt As New DataTable()
         Dim Str As New System.Text.StringBuilder()
@@ -27,7 +27,6 @@ Partial Public Class LRAjaxRequest
             ObjGenFn.CheckSession()
             _HosDto = _SettingsBLL.GetHospitalSettings()
             ''ProcGroups
-            Dim _DateType As String = Request("DateType")
             Dim PgCode As String = Convert.ToString(Session("PgCode"))
             Dim _FromDate As DateTime, _ToDate As DateTime
 
@@ -171,9 +170,7 @@ Partial Public Class LRAjaxRequest
                 _strCondition += "And Billmast.Bmd_Date <= To_Date('" & _ToDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & " 23:59:59','dd/MM/yyyy hh24:mi:ss ') "
             End If
             '''''Param
-            Dim _LabParam As New LABParameterSettingDTO
-            Dim _LabReportBLL = New Cylaza.Sysatro.CAS.Domain.LabResultBLL()
-            _LabParam = _LabReportBLL.GetLabParameter(Session("HoCode"), Session("LbCode"))
+            Dim _LabParam As LABParameterSettingDTO = _LabResultBLL.GetLabParameter(Session("HoCode"), Session("LbCode"))
             _SampleDT = _LabResultBLL.GetAddendumEntryData(PgCode, Session("LbCode"), Session("HoCode").ToString.Trim, "", "", "", _strCondition.Trim)
             Str.AppendLine("<div id='DivDashBoardIP' class='LGShadow Heightclass' >")
             Str.AppendLine("<div id='DivInPatListPending' class='InnerHeight' style='max-height: 450px;overflow: auto;'>")
@@ -198,7 +195,6 @@ Partial Public Class LRAjaxRequest
 
             Str.AppendLine("<tbody>")
             Dim slno As Integer = 0
-            Dim slnoNow As Integer
             Dim Vip As Integer = 0
             Dim VVip As Integer = 0
             Dim EmrgencyCount As Integer = 0
@@ -217,7 +213,6 @@ Partial Public Class LRAjaxRequest
                     End If
                     Str.AppendLine("<tr class='btnresultEntry' data-remark='" & Server.HtmlEncode(DR("TESTOUTSIDEREMARKS").ToString) & "'>")
                     Str.AppendLine("<td>" & slno & "</td>")
-                    Dim PtName As String = ""
                     If DR("Bmc_Ipop") = "O" Then
                         OPCount = OPCount + 1
                         Str.AppendLine("<td><div  class='OP Legend '>OP</div></td>")
@@ -371,10 +366,6 @@ Partial Public Class LRAjaxRequest
             Str.AppendLine(" </div>")
 
             '' =============================Right Side
-            Dim TotalPatCount As Integer = 0
-            Dim WardVal As String = ""
-            Dim dtSettings As New DataTable
-            Dim dtGetWardNP As New DataTable
             Str.AppendLine(" <div id='DivRightSummary' class='LGShadow Heightclass' style='display:none;' >  ")
             Str.AppendLine("<div id='DivSummaryCap' style='width: 15px;'><img id='imgSummExpand' src='../img/Expand.png' alt='' style='top: 312px; position: absolute; left: -3px;' title='Show Summary [Alt + X]' accesskey='X'></div>")
             Str.AppendLine("  <img class='NewButton' id='btnRefresh' title='Refresh' src='../img/Refresh.png' style='vertical-align: middle;position: absolute; margin-left: 2%;margin-top: 1px;right:2px;'  /> " & vbTab & "<h1 style='margin-top: 0px;'>Summary Information</h1>     ")
@@ -411,7 +402,6 @@ Partial Public Class LRAjaxRequest
             Str.AppendLine(" <div class='SummaryNote Mech Mechine'>Machine Result</div>   ")
             Str.AppendLine("     </div> ")
 
-            slnoNow = TotalPatCount
             Str.AppendLine("     <div class='SummaryMain'>")
             Str.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & _SampleDT.Rows.Count & "</div>")
             Str.AppendLine(" <div class='SummaryNote'><b class='DocName'>Total Pending</b></div>  ")

@@ -13,11 +13,9 @@ Partial Public Class LRAjaxRequest
         Dim GenFun As New GenFunction
         Dim LRBLL As New LabResultBLL
         Dim TestResult As New DataTable
-        Dim sTestResult As String = ""
         Dim sbToDisplay As New Text.StringBuilder
-        Dim LeftCount As Int32 = 0
         Dim settings As New SettingsBLL
-        Dim ho As New HospitalSettingsDto
+        Dim ho As HospitalSettingsDto
         Dim sSql As String
         Dim scode As String
         Dim Fdate As DateTime = Nothing
@@ -27,20 +25,7 @@ Partial Public Class LRAjaxRequest
             GenFun.CheckSession()
             ho = settings.GetHospitalSettings
 
-
-            Dim sUser As String
-
             Dim dt As New DataTable
-
-
-            Dim OriginUrl As String = ""
-            Dim host As String
-
-            OriginUrl = HttpContext.Current.Request.Url.AbsoluteUri
-            sUser = HttpContext.Current.Request.Url.AbsolutePath
-            host = HttpContext.Current.Request.Url.Host
-
-            Dim providertype As String = ""
 
             If Not IsNothing(Request("Fdate")) And Not IsNothing(Request("Tdate")) Then
                 If Not GenFun.ConvertToDate(Request("Fdate").Trim, Fdate, "dd/MM/yyyy") Then
@@ -208,7 +193,6 @@ Partial Public Class LRAjaxRequest
             Dim spcleimg As String
             Dim infect As String
             Dim ptphoto As String
-            Dim ModCount As Integer = dt1.Rows.Count
 
             sbToDisplay.AppendLine("<div id='DivDashBoardIP' class='LGShadow' >")
             sbToDisplay.AppendLine("   	<div id='DivInPatListPending' style='width: 100%;max-height: 450px;overflow: auto;'>")
@@ -217,8 +201,6 @@ Partial Public Class LRAjaxRequest
             Dim vvip As Integer = 0
             Dim EMR As Integer = 0
             Dim IP As Integer = 0
-            Dim ReTestCount As Integer = 0
-            Dim percent As Integer = 0
             Dim Op As Integer = 0
 
             If dt1.Rows.Count > 0 Then
@@ -378,11 +360,6 @@ Partial Public Class LRAjaxRequest
             sbToDisplay.AppendLine("    </div>")
             sbToDisplay.AppendLine(" </div>")
 
-
-            LeftCount = 0
-            Dim DocName As String = ""
-            Dim dt2 As New DataTable
-            Dim dt_reporting As New DataTable
             sbToDisplay.AppendLine("         <div id='DivRightSummary' class='LGShadow' >                  ")
             sbToDisplay.AppendLine("  <img class='NewButton' id='btnRefreshVeri' title='Refresh' src='../img/Refresh.png' style='vertical-align: middle;position: absolute; margin-left: 2%;margin-top: 1%;' onclick='ReloadPage();' /> 	<h1 style='margin-top: 0px;margin-left: 11%;'>Summary Information</h1>             ")
             sbToDisplay.AppendLine("      <!-- Summary Values and Notes -->                               ")
@@ -407,7 +384,6 @@ Partial Public Class LRAjaxRequest
             sbToDisplay.AppendLine("         <div class='SummaryNote EMRS'>High Priority</div>           ")
             sbToDisplay.AppendLine("     </div> ")
 
-            Dim ReportingIndCount As Integer = LeftCount
             sbToDisplay.AppendLine("     <div class='SummaryMain'>                                        ")
             sbToDisplay.AppendLine("     	<div class='SummaryCount'>" & TestResult.Rows.Count & "</div>")
             sbToDisplay.AppendLine("         <div class='SummaryNote'><b class='DocName'>Total Pending</b></div>  ")

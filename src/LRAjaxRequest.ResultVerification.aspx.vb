@@ -18,26 +18,20 @@ Partial Public Class LRAjaxRequest
 
     Private Sub LR_ResultVerificationHomeLoad()
         Dim Tst As New GenFunction
-        Dim DtoSettings As HospitalSettingsDto
         Dim oResultBLL As New LabResultBLL
 
 
         Dim dt As New DataTable
-        Dim dticPatients As New DataTable
-        Dim ditcp As New DataTable
 
-        Dim sSql As String
         Dim PgCode As String
         Dim ssearch As String = ""
-        Dim tblCritical As String
         Dim dteToDate As Date = Nothing
         Dim dteFromDate As Date = Nothing
         Dim sbHTML As New System.Text.StringBuilder
         Dim nCount As Integer = 0
         Dim nResult As Integer = 0
         Dim oSettingsBLL As New SettingsBLL
-        Dim DtoHospitalSetting As New HospitalSettingsDto
-        Dim clinicCode As String = ""
+        Dim DtoHospitalSetting As HospitalSettingsDto
         Dim oLabParameter As LABParameterSettingDTO
         Try
             Tst.CheckSession()
@@ -45,29 +39,6 @@ Partial Public Class LRAjaxRequest
             DtoHospitalSetting = oSettingsBLL.GetHospitalSettings()
             Dim dtpgroup As New DataTable
 
-            Dim strDES_TYPE As String = ""
-            Dim ColFormat As String
-            Dim hospserver As String = ""
-            Dim HospName As String = ""
-            Dim hdServ As String = ""
-            Dim hdClinic As String = ""
-            Dim hdDoctor As String = ""
-            Dim Request_Log As String
-            Dim WSapiProtocal As String
-            Dim WSapiUrl As String
-            Dim WSapiPort As String
-            Dim WSapiQuery As String
-            Dim wsRequest As WebRequest
-            Dim WSapiFullUrl As String
-
-            Request_Log = Application("Request_Log")
-            WSapiProtocal = Application("WSapiProtocal")
-            WSapiUrl = Application("WSapiUrl")
-            WSapiPort = Application("WSapiPort")
-            WSapiQuery = Application("WSapiQuery")
-            WSapiFullUrl = System.Web.HttpContext.Current.Request.Url.AbsoluteUri
-            Dim WSapiFull As String = System.Web.HttpContext.Current.Request.Url.AbsolutePath
-            Dim Host As String = System.Web.HttpContext.Current.Request.Url.Host
             Dim DateType As String = Request("DateType")
             If Not IsNothing(Request("Fdate")) And Not IsNothing(Request("Tdate")) Then
                 If Not Tst.ConvertToDate(Request("Fdate").Trim, dteFromDate, "dd/MM/yyyy") Then
@@ -81,8 +52,7 @@ Partial Public Class LRAjaxRequest
 
 
             'Added Lab Parameter for Entered By User to see only Machine Value as Normal/Abnormal - 10/16/2019
-            oLabParameter = New LABParameterSettingDTO
-            oLabParameter = New LabResultBLL().GetLabParameter(Session("HoCode"), Session("LbCode"))
+            oLabParameter = oResultBLL.GetLabParameter(Session("HoCode"), Session("LbCode"))
 
             PgCode = Convert.ToString(Session("PgCode"))
             If PgCode.Trim = "ALL" Then
@@ -113,7 +83,6 @@ Partial Public Class LRAjaxRequest
             End If
 
             nCount = 0
-            Dim AddiCriteria = ""
             ssearch = ""
 
             If Not IsNothing(Request("NumType")) Then
@@ -258,7 +227,6 @@ Partial Public Class LRAjaxRequest
                                                "PTN_DAYAGE", "bmd_date", "DOC_NAME", "MHC_DESC", "BM_NO", "ttc_pttype", "TSC_URGENT",
                                                "BMC_IPOP", "InfectStatus", "insured", "BMC_MLC", "bmc_donor", "NsBed", "ip_no",
                                                "do_code", "RHC_DESC")
-            Dim TotalCount As Integer = dist.Rows.Count
 
             sbHTML.AppendLine("<div id='DivDashBoardIP' class='LGShadow Heightclass' >")
 
@@ -272,8 +240,6 @@ Partial Public Class LRAjaxRequest
             Dim EmergencyCount As Integer = 0
             Dim IPCount As Integer = 0
             Dim OPCount As Integer = 0
-            Dim pttypeVVIP As Integer = 0
-            Dim pttypeVIP As Integer = 0
 
             If dist.Rows.Count > 0 Then
                 For Each row As DataRow In dist.Select("", "BM_NO asc")
@@ -434,14 +400,6 @@ Partial Public Class LRAjaxRequest
             sbHTML.AppendLine("    </div>")
             sbHTML.AppendLine(" </div>")
             'Grid List End
-
-            Dim ProResult As Integer = 0
-            Dim EnteredCount As Integer = 0
-            Dim Abnorm As Integer = 0
-
-            Dim EnteredBy As String = ""
-            Dim dtEnter As New DataTable
-            Dim dtSyn As New DataTable
 
             'Summary Divesion 
 

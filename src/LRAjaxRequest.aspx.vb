@@ -65,24 +65,15 @@ Partial Public Class LRAjaxRequest
             GenFun.CheckSession()
             Dim Lrbll As New LabResultBLL
             Dim TestResult As New DataTable
-            Dim TestResultHTML As String
             Dim StrSql As String
             Dim DtFrom As DateTime
             Dim DtTo As DateTime
             Dim htmlStr As New StringBuilder
             Dim Setbll As New SettingsBLL
             Dim CrSno As Integer = 0
-            Dim hospitalDto As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
-            hospitalDto = Setbll.GetHospitalSettings
-            Dim CIMCertificate As String = ""
-            Dim StrVIPVVIP As String
-            Dim TestResultCIMC As DataTable
-            Dim TestResultVIMC As DataTable
+            Dim hospitalDto As HospitalSettingsDto = Setbll.GetHospitalSettings
             Dim DtRange As New DataTable
             Dim ProcName As String = ""
-            Dim StrCurrentpages As String = System.Web.HttpContext.Current.Request.Url.AbsoluteUri
-            Dim StrUrl As String = System.Web.HttpContext.Current.Request.Url.AbsolutePath
-            Dim StrWeb As String = System.Web.HttpContext.Current.Request.Url.Host
             Dim PgCode As String = Convert.ToString(Session("PgCode"))
             If PgCode.Trim = "ALL" Then
                 DtRange = Lrbll.GetProcedureGroups(Request("Module"), Session("UserCode"))
@@ -256,8 +247,7 @@ Partial Public Class LRAjaxRequest
 
             End If
 
-            Dim LrCon As New LABParameterSettingDTO
-            LrCon = (New Cylaza.Sysatro.CAS.Domain.LabResultBLL).GetLabParameter(Session("HoCode"), Session("LbCode"))
+            Dim LrCon As LABParameterSettingDTO = Lrbll.GetLabParameter(Session("HoCode"), Session("LbCode"))
             Dim ClinicCode As String = ""
             If Len(Request("RhCode")) > 0 Then
                 ClinicCode = Request("RhCode")
@@ -296,7 +286,6 @@ Partial Public Class LRAjaxRequest
             htmlStr.AppendLine("     <tbody >")
 
             CrSno = 0
-            Dim cr As Integer
             Dim vipcount As Integer = 0
             Dim vvipcount As Integer = 0
             Dim tcount As Integer = 0
@@ -319,7 +308,6 @@ Partial Public Class LRAjaxRequest
 
                     htmlStr.AppendLine("<td>" & CrSno & "</td>")
 
-                    Dim PtType As String = ""
                     If dr("BMC_IPOP") = "O" Then
                         Acount = Acount + 1
                         htmlStr.AppendLine("<td><div  class='OP Legend '>OP</div></td>")
@@ -548,12 +536,6 @@ Partial Public Class LRAjaxRequest
 
             htmlStr.AppendLine(" </div>")
 
-
-            Dim TotalTests As Integer = 0
-            Dim TestType As String = ""
-
-            TestResultCIMC = New DataTable
-            TestResultVIMC = New DataTable
             htmlStr.AppendLine("         <div id='DivRightSummary' class='LGShadow Heightclass' style='display:none;' >                  ")
             htmlStr.AppendLine("<div id='DivSummaryCap' style='width: 15px;'><img id='imgSummExpand' src='../img/Expand.png' alt='' style='top: 312px; position: absolute; left: -3px;' title='Show Summary [Alt + X]' accesskey='X'></div>")
             htmlStr.AppendLine("  <img class='NewButton' id='btnRefresh' title='Refresh' src='../img/Refresh.png' style='vertical-align: middle;position: absolute; margin-left: 2%;margin-top: 1px;right:2px;'  /> 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
@@ -590,7 +572,6 @@ Partial Public Class LRAjaxRequest
             htmlStr.AppendLine("         <div class='SummaryNote Mech Mechine'>Machine Result</div>           ")
             htmlStr.AppendLine("     </div> ")
 
-            cr = TotalTests
             htmlStr.AppendLine("     <div class='SummaryMain'>                                        ")
             htmlStr.AppendLine("     	<div class='SummaryCount'>" & TestResult.Rows.Count & "</div>")
             htmlStr.AppendLine("         <div class='SummaryNote'><b class='DocName'>Total Pending</b></div>  ")
