@@ -256,12 +256,12 @@ Partial Public Class LRAjaxRequest
                         PrName = ""
                         Str.AppendLine("<td ></td>")
                     End If
-                    Dim PName2 As String = ""
-                    PName2 = DR("Pdc_Desc").ToString.Trim
-                    If (Len(PName2.Trim) > 15) Then
-                        PName2 = Microsoft.VisualBasic.Left(PName2, 15).Trim + "..."
+                    Dim TestTrim As String = ""
+                    TestTrim = DR("Pdc_Desc").ToString.Trim
+                    If (Len(TestTrim.Trim) > 15) Then
+                        TestTrim = Microsoft.VisualBasic.Left(TestTrim, 15).Trim + "..."
                     End If
-                    Str.AppendLine("<td  class='EnableSelection' title='" & Server.HtmlEncode(DR("PDC_DESC").ToString) & "'>" & Server.HtmlEncode(PName2) & "")
+                    Str.AppendLine("<td  class='EnableSelection' title='" & Server.HtmlEncode(DR("PDC_DESC").ToString) & "'>" & Server.HtmlEncode(TestTrim) & "")
 
                     If (DR("Bmc_Mlc") = "Y") Then
                         Str.AppendLine("<img src='../Img/Mlc.png' style='float:right;padding: 2px 4px;'  title='MLC' />")

@@ -15,7 +15,7 @@ Partial Public Class LRAjaxRequest
         Dim TestResult As New DataTable
         Dim sbToDisplay As New Text.StringBuilder
         Dim settings As New SettingsBLL
-        Dim ho As HospitalSettingsDto
+        Dim hospitalDto As HospitalSettingsDto
         Dim sSql As String
         Dim scode As String
         Dim Fdate As DateTime = Nothing
@@ -23,7 +23,7 @@ Partial Public Class LRAjaxRequest
 
         Try
             GenFun.CheckSession()
-            ho = settings.GetHospitalSettings
+            hospitalDto = settings.GetHospitalSettings
 
             Dim dt As New DataTable
 
@@ -74,10 +74,10 @@ Partial Public Class LRAjaxRequest
                     Case "BW"
                         If Request("NumWise").Trim.Length > 0 Then
                             Dim Paytype As String = Request("PayType").Trim
-                            Dim MaxCountPageNo As Int32 = 0
-                            Dim shist As String = ConfigurationManager.AppSettings("SinglePageLabeResult")
-                            If Not IsNothing(shist) Then
-                                MaxCountPageNo = shist
+                            Dim LabResultInSinglePage As Int32 = 0
+                            Dim strLabResultInSinglePage As String = ConfigurationManager.AppSettings("SinglePageLabeResult")
+                            If Not IsNothing(strLabResultInSinglePage) Then
+                                LabResultInSinglePage = strLabResultInSinglePage
                             End If
                             sSql = sSql & " and billmast.bmc_slno in (SELECT (billmast.bmc_slno)  FROM billmast, testresult WHERE "
                             sSql = sSql & "    billmast.bmc_slno = testresult.bmc_slno   "
@@ -192,7 +192,7 @@ Partial Public Class LRAjaxRequest
             Dim SpclReq As String
             Dim spcleimg As String
             Dim infect As String
-            Dim ptphoto As String
+            Dim VipImg As String
 
             sbToDisplay.AppendLine("<div id='DivDashBoardIP' class='LGShadow' >")
             sbToDisplay.AppendLine("   	<div id='DivInPatListPending' style='width: 100%;max-height: 450px;overflow: auto;'>")
@@ -215,24 +215,24 @@ Partial Public Class LRAjaxRequest
 
                     infect = ""
                     If IsDBNull(row("InfectStatus")) = False Then
-                        Dim ServNo As String = ""
+                        Dim PatientNo As String = ""
                         If Not IsDBNull(row("PT_NO")) Then
-                            ServNo = row("PT_NO")
+                            PatientNo = row("PT_NO")
                         End If
                         If row("InfectStatus") = "VL" Then
-                            infect = "<div class='InfectionFlag' data-infdisptno='" & HttpUtility.HtmlEncode(ServNo) & "'><img id='imgalert' class='Vulnerable'  src='../img/Diseases.png' alt='alert img' width='16px' >"
+                            infect = "<div class='InfectionFlag' data-infdisptno='" & HttpUtility.HtmlEncode(PatientNo) & "'><img id='imgalert' class='Vulnerable'  src='../img/Diseases.png' alt='alert img' width='16px' >"
                         End If
                         If row("InfectStatus") = "CN" Then
-                            infect = "<div class='InfectionFlag' data-infdisptno='" & HttpUtility.HtmlEncode(ServNo) & "'><img id='imgalert' class='Vulnerable Contagious' src='../img/Diseases.png' alt='alert img' width='16px'>"
+                            infect = "<div class='InfectionFlag' data-infdisptno='" & HttpUtility.HtmlEncode(PatientNo) & "'><img id='imgalert' class='Vulnerable Contagious' src='../img/Diseases.png' alt='alert img' width='16px'>"
                         End If
                     End If
-                    ptphoto = ""
+                    VipImg = ""
                     If row("ttc_pttype") = "VIP" Then
                         Vip = Vip + 1
-                        ptphoto = "<img style=' float: right;padding: 2px 4px;' src='../img/vip.png' alt='VIP' />"
+                        VipImg = "<img style=' float: right;padding: 2px 4px;' src='../img/vip.png' alt='VIP' />"
                     ElseIf row("ttc_pttype") = "VVIP" Then
                         vvip = vvip + 1
-                        ptphoto = "<img style=' float: right;padding: 2px 4px;' src='../img/vvip.png' alt='VVIP' /> "
+                        VipImg = "<img style=' float: right;padding: 2px 4px;' src='../img/vvip.png' alt='VVIP' /> "
                     End If
 
                     SpclReq = ""
@@ -255,7 +255,7 @@ Partial Public Class LRAjaxRequest
 
 
                     sbToDisplay.AppendLine("<td style='width:15%'>Bill # <span class='DispValue'>" & HttpUtility.HtmlEncode(Convert.ToString(row("BM_NO"))) & "</span>" & spcleimg & "</td>")
-                    sbToDisplay.AppendLine("<td class='EnableSelection' >Patient # <span class='DispValue'>" & HttpUtility.HtmlEncode(Convert.ToString(row("pt_no"))) & "</span>" & SpclReq.Trim & "" & ptphoto & "" & infect & "")
+                    sbToDisplay.AppendLine("<td class='EnableSelection' >Patient # <span class='DispValue'>" & HttpUtility.HtmlEncode(Convert.ToString(row("pt_no"))) & "</span>" & SpclReq.Trim & "" & VipImg & "" & infect & "")
 
                     sbToDisplay.AppendLine("  Age/Sex : <span class='DispValue'>" & HttpUtility.HtmlEncode(Convert.ToString(row("PTN_YEARAGE"))) & "/" & HttpUtility.HtmlEncode(Convert.ToString(row("PTC_SEX"))) & "</span>")
 

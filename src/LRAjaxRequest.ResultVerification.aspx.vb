@@ -17,7 +17,7 @@ Partial Public Class LRAjaxRequest
 #Region "Lab Result Verification - 18/12/2018 - Cloned from main"
 
     Private Sub LR_ResultVerificationHomeLoad()
-        Dim Tst As New GenFunction
+        Dim GenFun As New GenFunction
         Dim oResultBLL As New LabResultBLL
 
 
@@ -34,18 +34,18 @@ Partial Public Class LRAjaxRequest
         Dim DtoHospitalSetting As HospitalSettingsDto
         Dim oLabParameter As LABParameterSettingDTO
         Try
-            Tst.CheckSession()
+            GenFun.CheckSession()
 
             DtoHospitalSetting = oSettingsBLL.GetHospitalSettings()
             Dim dtpgroup As New DataTable
 
             Dim DateType As String = Request("DateType")
             If Not IsNothing(Request("Fdate")) And Not IsNothing(Request("Tdate")) Then
-                If Not Tst.ConvertToDate(Request("Fdate").Trim, dteFromDate, "dd/MM/yyyy") Then
+                If Not GenFun.ConvertToDate(Request("Fdate").Trim, dteFromDate, "dd/MM/yyyy") Then
                     dteFromDate = DateTime.Now.AddMonths(-2)
                 End If
 
-                If Not Tst.ConvertToDate(Request("Tdate").Trim, dteToDate, "dd/MM/yyyy") Then
+                If Not GenFun.ConvertToDate(Request("Tdate").Trim, dteToDate, "dd/MM/yyyy") Then
                     dteToDate = DateTime.Now
                 End If
             End If
@@ -198,9 +198,9 @@ Partial Public Class LRAjaxRequest
                 ssearch += " and testresult.TSC_URGENT='H' "
             End If
 
-            Dim result As Boolean = False
+            Dim ProvisionalResult As Boolean = False
             If Not IsNothing(Request("ProResult")) AndAlso Request("ProResult") = "Y" Then
-                result = True
+                ProvisionalResult = True
             End If
 
             Dim DoubleVer As Boolean = False
@@ -213,11 +213,11 @@ Partial Public Class LRAjaxRequest
                 AddendumVer = True
             End If
 
-            Dim rhName As String = ""
+            Dim RhCode As String = ""
             If Len(Request("RhCode")) > 0 Then
-                rhName = Request("RhCode")
+                RhCode = Request("RhCode")
             End If
-            dt = oResultBLL.GetResultVerification(PgCode, Session("LbCode").ToString.Trim, ssearch, "", "", "", DoubleVer, result, AddendumVer, rhName)
+            dt = oResultBLL.GetResultVerification(PgCode, Session("LbCode").ToString.Trim, ssearch, "", "", "", DoubleVer, ProvisionalResult, AddendumVer, RhCode)
 
             Dim dv As DataView = New DataView(dt)
 
@@ -266,13 +266,13 @@ Partial Public Class LRAjaxRequest
                         End If
                     End If
 
-                    Dim ptRemarks As String = ""
+                    Dim VipImg As String = ""
                     If row("ttc_pttype") = "VIP" Then
                         VipCount = VipCount + 1
-                        ptRemarks = "<img src='../Img/vip.png' style='float: right;' alt='VIP' title='VIP' /> "
+                        VipImg = "<img src='../Img/vip.png' style='float: right;' alt='VIP' title='VIP' /> "
                     ElseIf row("ttc_pttype") = "VVIP" Then
                         VVipCount = VVipCount + 1
-                        ptRemarks = "<img src='../Img/vvip.png' style='float: right;' alt='VVIP' title='VVIP' />"
+                        VipImg = "<img src='../Img/vvip.png' style='float: right;' alt='VVIP' title='VVIP' />"
                     End If
                     'Knowing that tool Tips are not working in HTML 5
                     Dim srposition As String = ""
@@ -291,7 +291,7 @@ Partial Public Class LRAjaxRequest
                     End If
                     sbHTML.AppendLine("<td class='EnableSelection' style='width:15%'>Bill # <span class='DispValue'>" & HttpUtility.HtmlEncode(row("BM_NO").ToString()) & "</span>" & OPIPClass & "</td>")
 
-                    sbHTML.AppendLine("<td class='EnableSelection' >Patient ID <span class='DispValue'>" & HttpUtility.HtmlEncode(row("pt_no").ToString()) & "" & srposition.Trim & "" & ptRemarks & "" & InfectionStatus & "</span>")
+                    sbHTML.AppendLine("<td class='EnableSelection' >Patient ID <span class='DispValue'>" & HttpUtility.HtmlEncode(row("pt_no").ToString()) & "" & srposition.Trim & "" & VipImg & "" & InfectionStatus & "</span>")
                     Dim gender As String = ""
                     If Not IsDBNull(row("PTC_SEX")) Then
                         Select Case row("PTC_SEX")
@@ -353,10 +353,10 @@ Partial Public Class LRAjaxRequest
 
 
                         Try
-                            Dim dtTest As DataTable
-                            dtTest = ViewState("Rights")
+                            Dim dtRights As DataTable
+                            dtRights = ViewState("Rights")
 
-                            If dtTest.Select("CMENU_UNIQUEID='TREATMENT_SUMMARY'").Count > 0 Then
+                            If dtRights.Select("CMENU_UNIQUEID='TREATMENT_SUMMARY'").Count > 0 Then
                                 TrSummary = "<img src='../img/TreatmentSum.png' id='btnTrSummary' alt='Treatment Summary' class='NewButton PToolClick' title='" & IIf(row("BMC_IPOP") = "O", "Treatment Summary", "Progress Note Summary") & "'"
                                 TrSummary += "style='margin-top: -5px;margin-left: 10px;display: inline;float: right;height: 13px;' data-ptno='" & HttpUtility.HtmlEncode(row("PT_NO").ToString()) & "' data-ipop='" & HttpUtility.HtmlEncode(row("BMC_IPOP").ToString()) & "' "
                                 TrSummary += "data-IPNo='" & HttpUtility.HtmlEncode(row("ip_no").ToString()) & "' "
@@ -365,8 +365,8 @@ Partial Public Class LRAjaxRequest
                                 TrSummary = ""
                             End If
                         Catch ex As Exception
-                            Tst.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
-                            Tst.RunScript(Me, "ShowError('Warning','Unable to confirm rights');", False)
+                            GenFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+                            GenFun.RunScript(Me, "ShowError('Warning','Unable to confirm rights');", False)
                         End Try
                     Else
                         TrSummary = ""
@@ -502,8 +502,8 @@ Partial Public Class LRAjaxRequest
 
             Response.Write(sbHTML.ToString())
         Catch ex As Exception
-            Dim TstError As New GenFunction
-            TstError.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            Dim GeneralFunction As New GenFunction
+            GeneralFunction.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " + System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             Response.Write("Failed To Load Verification Home! Please Check Error Log !")
         End Try
     End Sub

@@ -72,13 +72,13 @@ Partial Public Class LRAjaxRequest
             Dim Setbll As New SettingsBLL
             Dim CrSno As Integer = 0
             Dim hospitalDto As HospitalSettingsDto = Setbll.GetHospitalSettings
-            Dim DtRange As New DataTable
+            Dim dtpgroup As New DataTable
             Dim ProcName As String = ""
             Dim PgCode As String = Convert.ToString(Session("PgCode"))
             If PgCode.Trim = "ALL" Then
-                DtRange = Lrbll.GetProcedureGroups(Request("Module"), Session("UserCode"))
+                dtpgroup = Lrbll.GetProcedureGroups(Request("Module"), Session("UserCode"))
                 PgCode = ""
-                For Each dr As DataRow In DtRange.Rows
+                For Each dr As DataRow In dtpgroup.Rows
                     PgCode = PgCode & "'" & dr("PG_CODE") & "',"
                 Next
                 PgCode = PgCode.Trim.TrimEnd(",")
@@ -248,11 +248,11 @@ Partial Public Class LRAjaxRequest
             End If
 
             Dim LrCon As LABParameterSettingDTO = Lrbll.GetLabParameter(Session("HoCode"), Session("LbCode"))
-            Dim ClinicCode As String = ""
+            Dim RhCode As String = ""
             If Len(Request("RhCode")) > 0 Then
-                ClinicCode = Request("RhCode")
+                RhCode = Request("RhCode")
             End If
-            TestResult = Lrbll.GetTestResult(PgCode, Session("LbCode"), Session("HoCode").ToString.Trim, "", "", "", StrSql.Trim, ClinicCode)
+            TestResult = Lrbll.GetTestResult(PgCode, Session("LbCode"), Session("HoCode").ToString.Trim, "", "", "", StrSql.Trim, RhCode)
             htmlStr.AppendLine("<div id='DivDashBoardIP' class='LGShadow Heightclass' >")
             htmlStr.AppendLine("   	<div id='DivInPatListPending' class='InnerHeight' style='max-height: 450px;overflow: auto;'>")
             htmlStr.AppendLine("    <table width='100%'  border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblIpList' >")
@@ -288,8 +288,8 @@ Partial Public Class LRAjaxRequest
             CrSno = 0
             Dim vipcount As Integer = 0
             Dim vvipcount As Integer = 0
-            Dim tcount As Integer = 0
-            Dim Acount As Integer = 0
+            Dim IPCount As Integer = 0
+            Dim OPCount As Integer = 0
             Dim drTest As DataRow()
             Dim Priority As Integer = 0
             Dim Mechvalue As Integer = 0
@@ -309,10 +309,10 @@ Partial Public Class LRAjaxRequest
                     htmlStr.AppendLine("<td>" & CrSno & "</td>")
 
                     If dr("BMC_IPOP") = "O" Then
-                        Acount = Acount + 1
+                        OPCount = OPCount + 1
                         htmlStr.AppendLine("<td><div  class='OP Legend '>OP</div></td>")
                     Else
-                        tcount = tcount + 1
+                        IPCount = IPCount + 1
                         htmlStr.AppendLine("<td><div  class='IP Legend '>IP</div></td>")
                     End If
 
@@ -544,11 +544,11 @@ Partial Public Class LRAjaxRequest
             htmlStr.AppendLine("  <div style='overflow:auto;' class='divSummaryInner'>")
             htmlStr.AppendLine("     <div class='SummaryMain'>                                        ")
             htmlStr.AppendLine("     <div id='DivOP1'  style='cursor: pointer;' class='SummaryMain'>                                        ")
-            htmlStr.AppendLine("     	<div class='SummaryCount OPS'>" & Acount & "</div>")
+            htmlStr.AppendLine("     	<div class='SummaryCount OPS'>" & OPCount & "</div>")
             htmlStr.AppendLine("         <div class='SummaryNote OPS'>OP Pending</div>          ")
             htmlStr.AppendLine("     </div>")
             htmlStr.AppendLine("     <div id='DivIP1'  style='cursor: pointer;' class='SummaryMain'>                                        ")
-            htmlStr.AppendLine("     	<div class='SummaryCount IPS'>" & tcount & "</div>")
+            htmlStr.AppendLine("     	<div class='SummaryCount IPS'>" & IPCount & "</div>")
             htmlStr.AppendLine("         <div class='SummaryNote IPS'>IP Pending</div>        ")
             htmlStr.AppendLine("     </div>")
 
@@ -585,10 +585,10 @@ Partial Public Class LRAjaxRequest
             htmlStr.AppendLine("  <div><img src='../Img/vvip.png' style='float: right;' alt='VVIP' title='VVIP' /><span style='cursor: pointer; pointer;margin-top: -8px;margin-left: 17px;font-weight: bold;' class='Datacount'>" & vvipcount & "</span></div>")
             htmlStr.AppendLine("  <div><span style='padding: 6px;vertical-align: -webkit-baseline-middle;float: left;margin-right: -19px;'>OP</span>    <div id='DivOP' class='OP Legend '>")
             htmlStr.AppendLine("        OP<span  ")
-            htmlStr.AppendLine("style='cursor: pointer;margin-top: -20px;margin-left: 5px;' class='Datacount'>" & Acount & "</span></div></div>")
+            htmlStr.AppendLine("style='cursor: pointer;margin-top: -20px;margin-left: 5px;' class='Datacount'>" & OPCount & "</span></div></div>")
             htmlStr.AppendLine("<div><span style='padding: 6px;vertical-align: -webkit-baseline-middle;float: left;margin-right: -19px;'>IP</span>     <div id='DivIP' style='    margin-left: 27px;            ' class='IP Legend '>")
             htmlStr.AppendLine("        IP<span  ")
-            htmlStr.AppendLine("style='cursor: pointer;margin-top: -11px;margin-left: 4px;' class='Datacount'>" & tcount & "</span></div></div>")
+            htmlStr.AppendLine("style='cursor: pointer;margin-top: -11px;margin-left: 4px;' class='Datacount'>" & IPCount & "</span></div></div>")
 
             htmlStr.AppendLine(" <div><span style='padding: 6px;vertical-align: -webkit-baseline-middle;float: left;margin-right: -19px;'>High Priority</span>      <div id='DivEmrgency' class='Priority Legend ' title='High Priority Request' style='cursor: pointer;margin-top: 1px;margin-left: 17px;' >")
             htmlStr.AppendLine("     <b>HP</b><span  ")
