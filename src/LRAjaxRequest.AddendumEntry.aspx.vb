@@ -86,7 +86,7 @@ Partial Public Class LRAjaxRequest
                         End If
                     Case "PN"
                         If (Request("NumWise").Trim.Length > 0) Then
-                            _strCondition += "And Upper(Billmast.Ptc_Name) Like '%" + Request("NumWise").ToString.ToUpper.Trim.Replace("'", "''") + "%' "
+                            _strCondition += "And Upper(Billmast.Ptc_Name) Like '%" + Request("NumWise").ToUpper.Trim.Replace("'", "''") + "%' "
                         End If
                 End Select
             End If
@@ -104,7 +104,7 @@ Partial Public Class LRAjaxRequest
             End If
 
             If (Not IsNothing(Request("PtName"))) AndAlso Request("PtName").Trim.Length > 0 Then
-                _strCondition += " And Upper(Billmast.Ptc_Name) Like '%" + Request("PtName").ToString.ToUpper.Trim.Replace("'", "''") + "%' "
+                _strCondition += " And Upper(Billmast.Ptc_Name) Like '%" + Request("PtName").ToUpper.Trim.Replace("'", "''") + "%' "
             End If
 
             If (Not IsNothing(Request("Doctor"))) AndAlso Request("Doctor").Trim.Length > 0 Then

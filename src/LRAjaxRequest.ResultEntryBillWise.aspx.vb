@@ -117,7 +117,7 @@ Partial Public Class LRAjaxRequest
 
             If Not IsNothing(Request("PtName")) Then
                 If Request("PtName").Trim.Length > 0 Then
-                    sSql = sSql & " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToString.ToUpper.Trim.Replace("'", "''") & "%' "
+                    sSql = sSql & " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToUpper.Trim.Replace("'", "''") & "%' "
                 End If
 
             End If

@@ -132,7 +132,7 @@ Partial Public Class LRAjaxRequest
 
                     Case "PN"
                         If Request("NumWise").Trim.Length > 0 Then
-                            ssearch += " AND UPPER(BILLMAST.PTC_NAME) LIKE '%" & Request("NumWise").ToString.ToUpper.Trim.Replace("'", "''") & "%' "
+                            ssearch += " AND UPPER(BILLMAST.PTC_NAME) LIKE '%" & Request("NumWise").ToUpper.Trim.Replace("'", "''") & "%' "
                         End If
                 End Select
             End If
@@ -150,7 +150,7 @@ Partial Public Class LRAjaxRequest
             End If
 
             If Not IsNothing(Request("PtName")) AndAlso Request("PtName").Trim.Length > 0 Then
-                ssearch += " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToString.ToUpper.Trim.Replace("'", "''") & "%' "
+                ssearch += " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToUpper.Trim.Replace("'", "''") & "%' "
             End If
 
             If Not IsNothing(Request("Doctor")) AndAlso Request("Doctor").Trim.Length > 0 Then

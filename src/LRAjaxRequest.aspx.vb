@@ -145,7 +145,7 @@ Partial Public Class LRAjaxRequest
 
                     Case "PN" 'Patient Name
                         If Request("NumWise").Trim.Length > 0 Then
-                            StrSql = StrSql & " AND UPPER(BILLMAST.PTC_NAME) LIKE '%" & Request("NumWise").ToString.ToUpper.Trim.Replace("'", "''") & "%' "
+                            StrSql = StrSql & " AND UPPER(BILLMAST.PTC_NAME) LIKE '%" & Request("NumWise").ToUpper.Trim.Replace("'", "''") & "%' "
                         End If
                 End Select
 
@@ -169,7 +169,7 @@ Partial Public Class LRAjaxRequest
             End If
 
             If IsNothing(Request("PtName")) = False AndAlso Request("PtName").Trim.Length > 0 Then
-                StrSql = StrSql & " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToString.ToUpper.Trim.Replace("'", "''") & "%' "
+                StrSql = StrSql & " and upper(billmast.PTC_NAME) like '%" & Request("PtName").ToUpper.Trim.Replace("'", "''") & "%' "
             End If
 
             If IsNothing(Request("Doctor")) = False AndAlso Request("Doctor").Trim.Length > 0 Then
